@@ -21,7 +21,7 @@ namespace Quabera
         }
         public string Read(ushort limit)
         {
-            return _reader.StxEtxRequest("107A" + limit.ToString("X4"));
+            return _reader.StxEtxRequest("107A" + limit.ToString("X4")).Substring(4);
         }
         public void Write(string src)
         {
@@ -29,7 +29,7 @@ namespace Quabera
         }
         public string Peek(ushort limit)
         {
-            return _reader.StxEtxRequest("107C" + limit.ToString("X4"));
+            return _reader.StxEtxRequest("107C" + limit.ToString("X4")).Substring(4);
         }
         public void Discard()
         {

@@ -5,6 +5,8 @@ namespace Quabera {
         VerifySelected = 0x02,
         DetectCurrent = 0x03,
         NegotiateSelected = 0x04,
-        FindFastest = 0x05
+        FindFastest = 0x05,
+        Auto = Default,
+        PresetConfig = AssumeSelected
     }
 }

@@ -39,7 +39,7 @@ namespace Quabera
         public Thread StartSearch()
         {
             
-            IPEndPoint o = new IPEndPoint(IPAddress.Parse(MULTICAST_IP), MULTICAST_PORT);
+            IPEndPoint o = new IPEndPoint(IPAddress.Parse(Environment.GetEnvironmentVariable("QUABERA_DISCOVERY_IP") ?? MULTICAST_IP), MULTICAST_PORT);
             EndPoint iep = o;
             // Schicken 2 Anfragen (1 reicht wohl auch)
             _socket.SendTo(MULTICAST_DATA, 0, MULTICAST_DATA.Length, SocketFlags.None, iep);

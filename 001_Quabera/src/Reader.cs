@@ -4,6 +4,7 @@ using System.Threading;
 using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
+using System.IO.Ports;
 
 namespace Quabera
 {
@@ -133,7 +134,12 @@ namespace Quabera
 
         public static Device[] GetSerialPorts()
         {
-            return null;
+            List<Device> l = new List<Device>();
+            foreach (string port in SerialPort.GetPortNames())
+            {
+                l.Add(new Device { Port = port });
+            }
+            return l.ToArray();
         }
         public static Device[] GetUsbPorts()
         {

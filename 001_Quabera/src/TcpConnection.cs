@@ -7,11 +7,14 @@ namespace Quabera {
         TcpClient _client;
         NetworkStream _stream;
         string _name;
+        int _dstport = _port;
 
         internal TcpConnection(string hostname) : base() {
-            _client = new TcpClient(hostname, _port);
-            _name = hostname;
-            _stream = _client.GetStream();
+            string[] target = hostname.Split(':');
+            _name = target[0];
+            if (target.Length > 1)
+                _dstport = int.Parse(target[1]);
+            Open();
         }
 
         public override bool IsOpen {
@@ -37,7 +40,7 @@ namespace Quabera {
         }
 
         public override void Open() {
-            _client.Connect(_name, _port);
+            _client = new TcpClient(_name, _dstport);
             _stream = _client.GetStream();
         }
 

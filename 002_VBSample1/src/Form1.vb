@@ -51,7 +51,7 @@ Partial Public Class Form1
             If reader.IsConnected Then
                 Dim SystemControl As Quabera.SystemControl
                 SystemControl = reader.SystemControl()
-                Dim info As Quabera.ReaderInfos
+                Dim info As Quabera.DeviceInfo
                 info = SystemControl.ReadDeviceInfo()
                 Label_Version.Text = info.Version
             End If
