@@ -31,10 +31,8 @@ namespace Quabera
         protected override void OnShown(EventArgs e)
         {
             base.OnShown(e);
-            Cursor = Cursors.WaitCursor;
             _list.Items.AddRange(Reader.GetSerialPorts());
             _list.Items.AddRange(Reader.GetTcpIpPorts());
-            Cursor = Cursors.Default;
         }
 
         private void OK_Click(object sender, EventArgs e)
