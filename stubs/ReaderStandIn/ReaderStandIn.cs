@@ -107,9 +107,9 @@ namespace ReaderStandIn
                 { "6C24", p => "0y" + _iso.Count.ToString("X4") + string.Concat(_iso.Keys) },
                 { "4C20", p => ReadIsoBlock(Hex(p.Substring(0, 2)), p.Substring(4)) },
                 { "6F3C", p => "0y" + Inventory(p).Count.ToString("X4") },
-                { "6F3D", p => _inventory.Count.ToString("X4") + string.Concat(_inventory.Select(t => t.Entry)) },
+                { "6F3D", p => Entries() },
                 { "6F3E", p => Item(_inventory, Hex(p)).Entry },
-                { "6F3F", p => "0y" + Inventory(p).Count.ToString("X4") + string.Concat(_inventory.Select(t => t.Entry)) },
+                { "6F3F", p => { Inventory(p); return "0y" + Entries(); } },
                 { "4F38", p => Gen2Access(p, Hex(p.Substring(6, 2)), 8, (bank, start, count) => string.Concat(bank.Skip(start).Take(count).Select(w => "0y" + w.ToString("X4")))) },
                 { "5F38", p => Gen2Access(p, 1, 10, (bank, block, count) => { bank[block] = Hex(p.Substring(6, 4)); return "0y"; }) },
             };
@@ -172,12 +172,12 @@ namespace ReaderStandIn
                             return;
                         request.Append((char)b);
                     }
-                    int bcc = stream.ReadByte();
-                    string reply;
+                    string frame = request.ToString(), reply;
+                    bool checksum = stream.ReadByte() == Checksum(STX + frame + ETX);
                     lock (this)
-                        reply = Answer(request.ToString(), bcc == Checksum(STX + request.ToString() + ETX));
-                    byte[] frame = Encoding.GetEncoding("iso-8859-1").GetBytes(reply + Checksum(reply));
-                    stream.Write(frame, 0, frame.Length);
+                        reply = Answer(frame, checksum);
+                    byte[] bytes = Encoding.GetEncoding("iso-8859-1").GetBytes(reply + Checksum(reply));
+                    stream.Write(bytes, 0, bytes.Length);
                 }
             }
         }
@@ -263,6 +263,11 @@ namespace ReaderStandIn
             else
                 throw new Refusal(InvalidParameterValue);
             return _inventory;
+        }
+
+        string Entries()
+        {
+            return _inventory.Count.ToString("X4") + string.Concat(_inventory.Select(t => t.Entry));
         }
 
         string ReadIsoBlock(int block, string uid)
