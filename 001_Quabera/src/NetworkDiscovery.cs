@@ -42,8 +42,16 @@ namespace Quabera
             IPEndPoint o = new IPEndPoint(IPAddress.Parse(Environment.GetEnvironmentVariable("QUABERA_DISCOVERY_IP") ?? MULTICAST_IP), MULTICAST_PORT);
             EndPoint iep = o;
             // Schicken 2 Anfragen (1 reicht wohl auch)
-            _socket.SendTo(MULTICAST_DATA, 0, MULTICAST_DATA.Length, SocketFlags.None, iep);
-            _socket.SendTo(MULTICAST_DATA, 0, MULTICAST_DATA.Length, SocketFlags.None, iep);
+            try
+            {
+                _socket.SendTo(MULTICAST_DATA, 0, MULTICAST_DATA.Length, SocketFlags.None, iep);
+                _socket.SendTo(MULTICAST_DATA, 0, MULTICAST_DATA.Length, SocketFlags.None, iep);
+            }
+            catch
+            {
+                _socket.Close();
+                throw;
+            }
 
             _thread = new Thread(new ThreadStart(SearchWait));
             _thread.Name = "MulticastThread";

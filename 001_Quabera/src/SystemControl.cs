@@ -35,7 +35,7 @@ namespace Quabera
                     br = (ushort)baudrate;
                     break;
             }
-            _reader.StxEtxRequest("1003" + br.ToString());
+            _reader.StxEtxRequest("1003" + br.ToString("X4"));
             // see the specification - pkt.1003 for an explanation
             InterfaceTest();
         }

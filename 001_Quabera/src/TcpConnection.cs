@@ -1,3 +1,4 @@
+using System.IO;
 using System.Text;
 using System.Net.Sockets;
 
@@ -65,7 +66,10 @@ namespace Quabera {
         }
 
         public override char ReadChar() {
-            return (char)_stream.ReadByte();
+            int byt = _stream.ReadByte();
+            if (byt < 0)
+                throw new EndOfStreamException();
+            return (char)byt;
         }
     }
 }

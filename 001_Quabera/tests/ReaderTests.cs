@@ -50,10 +50,13 @@ public class ReaderTests : IDisposable
     [InlineData('\x06', "1001", 0, typeof(StxEtxFunctionMismatchException))]
     [InlineData('\x06', "100E", 1, typeof(StxEtxChecksumException))]
     [InlineData('\x15', "100E", 0, typeof(StxEtxFramingException))]
-    public void RejectsFaultyReplies(char lead, string reply, int bccError, Type expected)
+    [InlineData('\x06', "100E", 0, typeof(System.IO.EndOfStreamException), true)]
+    public void RejectsFaultyReplies(char lead, string reply, int bccError, Type expected, bool closesMidReply = false)
     {
         string frame = lead + "\x02" + reply + "\x03";
         frame += (char)(frame.Aggregate(bccError, (c, f) => c ^ f));
+        if (closesMidReply)
+            frame = frame.Remove(frame.Length - 2);
         TcpListener peer = new TcpListener(IPAddress.Loopback, 0);
         peer.Start();
         Task.Run(() =>

@@ -37,9 +37,13 @@ Partial Public Class Form1
             ' PresetConfig mode, initFile written by WinStt
             ' (mobile reader is not handled)
             Label_Device.Text = dscForm.Device.Name
+            If reader IsNot Nothing Then
+                reader.Close()
+            End If
             reader = New Quabera.Reader(dscForm.Device, _
             Quabera.InitStrategy.PresetConfig, True)
         End If
+        dscForm.Dispose()
 
     End Sub
 

@@ -70,7 +70,7 @@ namespace ReaderStandIn
             {
                 { "1001", p => Name + "/0310" },
                 { "1002", p => "" },
-                { "1003", p => { int.Parse(p); return ""; } },
+                { "1003", p => { Hex(p); return ""; } },
                 { "100A", p => "08000004" },
                 { "100E", p => p == "" ? string.Concat(_functions.Keys) : (_functions.ContainsKey(p) ? p : "") },
                 { "1010", p => { ushort v; _settings.TryGetValue(p.Substring(0, 2), out v); return v.ToString("X4"); } },
