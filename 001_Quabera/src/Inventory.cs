@@ -19,7 +19,7 @@ namespace Quabera
         }
         public IEnumerator GetEnumerator()
         {
-            return (IEnumerator)_tags.GetEnumerator();
+            return _tags.GetEnumerator();
         }
     }
 }

@@ -78,7 +78,7 @@ namespace Quabera
         #region Protocol Functions
         public string StxEtxRequest(string cmd)
         {
-            _connection.Write((char)Reader.STX + cmd + (char)Reader.ETX + Checksum((char)Reader.STX + cmd + (char)Reader.ETX));
+            _connection.Write(STX + cmd + ETX + Checksum(STX + cmd + ETX));
             string response = StxEtxWaitResponse(true);
             if (response.Substring(0, 4).ToUpper() != cmd.Substring(0, 4).ToUpper())
                 throw new StxEtxFunctionMismatchException();
@@ -90,15 +90,15 @@ namespace Quabera
         public string StxEtxWaitResponse(bool ack)
         {
             string s;
-            s = _connection.ReadTo(((char)ETX).ToString());
-            s += ((char)ETX);
+            s = _connection.ReadTo(ETX.ToString());
+            s += ETX;
             s += _connection.ReadChar();
 
-            if (s.StartsWith(((char)SYN).ToString()))
+            if (s.StartsWith(SYN.ToString()))
             {
                 throw new StxEtxException((StxEtxError)byte.Parse(s.Substring(6, 2), NumberStyles.HexNumber));
             }
-            else if (ack && !s.StartsWith(((char)ACK).ToString()))
+            else if (ack && !s.StartsWith(ACK.ToString()))
             {
                 throw new StxEtxFramingException();
             }
@@ -125,7 +125,7 @@ namespace Quabera
         }
         internal protected void StxEtxEsc()
         {
-            _connection.Write(((char)Reader.ESC).ToString());
+            _connection.Write(ESC.ToString());
             Thread.Sleep(250);
         }
         #endregion

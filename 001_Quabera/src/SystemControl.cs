@@ -49,7 +49,7 @@ namespace Quabera
                 u = uint.Parse(s, NumberStyles.HexNumber);
             }
             else
-                u = uint.Parse(s.Substring(0, 4), NumberStyles.HexNumber) + (UInt32)(uint.Parse(s.Substring(4, 4), NumberStyles.HexNumber) << 16);
+                u = uint.Parse(s.Substring(0, 4), NumberStyles.HexNumber) + (uint.Parse(s.Substring(4, 4), NumberStyles.HexNumber) << 16);
             // See EPCGlobal Specification for explanation of the encoding scheme
             return (TagType)u;
         }
