@@ -39,8 +39,7 @@ namespace Quabera
         public Thread StartSearch()
         {
             
-            IPEndPoint o = new IPEndPoint(IPAddress.Parse(Environment.GetEnvironmentVariable("QUABERA_DISCOVERY_IP") ?? MULTICAST_IP), MULTICAST_PORT);
-            EndPoint iep = o;
+            EndPoint iep = new IPEndPoint(IPAddress.Parse(Environment.GetEnvironmentVariable("QUABERA_DISCOVERY_IP") ?? MULTICAST_IP), MULTICAST_PORT);
             // Schicken 2 Anfragen (1 reicht wohl auch)
             try
             {
@@ -63,8 +62,7 @@ namespace Quabera
         {
             while(true)
             {
-                IPEndPoint hostep = new IPEndPoint(IPAddress.Any, MULTICAST_PORT);
-                EndPoint ep = hostep;
+                EndPoint ep = new IPEndPoint(IPAddress.Any, MULTICAST_PORT);
                 int backbufferlength = _socket.Available;
                 if (backbufferlength == 0)
                     backbufferlength = 32;
@@ -107,11 +105,9 @@ namespace Quabera
         public static Device[] Search(IPAddress local, int timeout, bool first)
         {
             results = new List<Device>();
-            Thread t;
-            NetworkDiscovery sock = new NetworkDiscovery(local, timeout);
-            sock.DeviceFound += new DeviceFoundHandler(discovery_DeviceFound);
-            t = sock.StartSearch();
-            t.Join();
+            NetworkDiscovery discovery = new NetworkDiscovery(local, timeout);
+            discovery.DeviceFound += new DeviceFoundHandler(discovery_DeviceFound);
+            discovery.StartSearch().Join();
 
             return results.ToArray();
         }

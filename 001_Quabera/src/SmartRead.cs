@@ -16,14 +16,13 @@ namespace Quabera
         {
             ushort index = 0;
             ushort chunklength = 64;
-            string r;
             while (index < src.Length)
             {
                 if (index + chunklength > src.Length)
                 {
                     chunklength = (ushort)(src.Length - index);
                 }
-                r = _reader.StxEtxRequest("1069" + index.ToString("X4") + chunklength.ToString("X4") + src.Substring(index, chunklength));
+                _reader.StxEtxRequest("1069" + index.ToString("X4") + chunklength.ToString("X4") + src.Substring(index, chunklength));
                 index += chunklength;
             }
         }
