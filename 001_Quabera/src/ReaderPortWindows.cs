@@ -9,37 +9,37 @@ namespace Quabera
     {
         public static Device[] GetUsbPorts()
         {
-            RegistryKey key1, key2;
-            string value = null;
-            ushort j;
+            RegistryKey enumKey, serialCommKey;
+            string port = null;
+            ushort count;
             uint i;
-            string s;
+            string deviceId;
             Device d;
             List<Device> results = new List<Device>();
             try {
-                key1 = Registry.LocalMachine.OpenSubKey("SYSTEM")
+                enumKey = Registry.LocalMachine.OpenSubKey("SYSTEM")
                                    .OpenSubKey("CurrentControlSet")
                                    .OpenSubKey("Services")
                                    .OpenSubKey("usbser")
                                    .OpenSubKey("Enum");
                 
-                if(key1 == null)
+                if(enumKey == null)
                     return results.ToArray();
                     
-                j = UInt16.Parse(key1.GetValue("Count").ToString());
-                for (i = 0; i < j; i++)
+                count = UInt16.Parse(enumKey.GetValue("Count").ToString());
+                for (i = 0; i < count; i++)
                 {
-                    s = (string)key1.GetValue(i.ToString());
-                    if (s.StartsWith("USB\\Vid_197e", StringComparison.OrdinalIgnoreCase))
+                    deviceId = (string)enumKey.GetValue(i.ToString());
+                    if (deviceId.StartsWith("USB\\Vid_197e", StringComparison.OrdinalIgnoreCase))
                     {
-                        key2 = Registry.LocalMachine.OpenSubKey("HARDWARE")
+                        serialCommKey = Registry.LocalMachine.OpenSubKey("HARDWARE")
                                                           .OpenSubKey("DEVICEMAP")
                                                           .OpenSubKey("SERIALCOMM");
-                        value = (string)key2.GetValue(@"\device\USBSER" + i.ToString("X3"));
+                        port = (string)serialCommKey.GetValue(@"\device\USBSER" + i.ToString("X3"));
                         
                         d = new Device();
                         d.Name = "Quabera USB Reader";
-                        d.Port = value;
+                        d.Port = port;
                         results.Add(d);
                         
                     }
