@@ -4,15 +4,15 @@ using System.Net.Sockets;
 
 namespace Quabera {
     class TcpConnection : Connection {
-        const ushort _port = 2101;
+        const ushort DEFAULT_PORT = 2101;
         TcpClient _client;
         NetworkStream _stream;
-        string _name;
-        int _dstport = _port;
+        string _hostname;
+        int _dstport = DEFAULT_PORT;
 
-        internal TcpConnection(string hostname) : base() {
-            string[] target = hostname.Split(':');
-            _name = target[0];
+        internal TcpConnection(string dst) : base() {
+            string[] target = dst.Split(':');
+            _hostname = target[0];
             if (target.Length > 1)
                 _dstport = int.Parse(target[1]);
             Open();
@@ -41,7 +41,7 @@ namespace Quabera {
         }
 
         public override void Open() {
-            _client = new TcpClient(_name, _dstport);
+            _client = new TcpClient(_hostname, _dstport);
             _stream = _client.GetStream();
         }
 
