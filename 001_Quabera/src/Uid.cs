@@ -24,8 +24,8 @@ namespace Quabera {
 
         public override string ToString() {
             StringBuilder builder = new StringBuilder();
-            foreach (var tag in data) {
-                builder.Append(tag.ToString("X2"));
+            foreach (var value in data) {
+                builder.Append(value.ToString("X2"));
             }
             return builder.ToString();
         }
@@ -38,8 +38,8 @@ namespace Quabera {
 
         public static explicit operator long (Uid uid) {
             long result = 0;
-            foreach (byte bit in uid) {
-                result = result * 256 + bit;
+            foreach (byte value in uid) {
+                result = result * 256 + value;
             }
             return result;
         }
